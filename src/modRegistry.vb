@@ -1,0 +1,160 @@
+Imports Microsoft.Win32
+
+''' <summary>
+''' Helpers that always open the 64-bit view and walk the path one segment at a time. Only the last
+''' segment is opened writable. An empty path, or one starting with a backslash, is not walked.
+''' </summary>
+Module modRegistry
+
+    Public Function RegistryDeleteValue(Root As RegistryHive, sPath As String, sName As String) As Boolean
+
+        On Error Resume Next
+
+        Dim lLoop As Long
+        Dim rKey As RegistryKey
+
+        rKey = RegistryKey.OpenBaseKey(Root, RegistryView.Registry64)
+        If Len(sPath) > 0 Then
+            If rKey.GetValue(sPath, "HardMonHandle", RegistryValueOptions.None) Is Nothing Then Return True
+
+            Dim sStrAr() As String
+            sStrAr = Split(sPath, "\")
+            If Len(sStrAr(0)) > 0 Then
+                For lLoop = 0 To UBound(sStrAr)
+                    rKey = rKey.OpenSubKey(sStrAr(lLoop), lLoop = UBound(sStrAr))
+                    If rKey Is Nothing Then Return False
+                Next
+                ' Returns False when a path segment or the named value is missing.
+                If rKey.GetValue(sName, Nothing) Is Nothing Then
+                    Return False
+                Else
+                    rKey.DeleteValue(sName)
+                    Select Case Root
+                        Case RegistryHive.CurrentUser
+                            If My.Computer.Registry.GetValue("HKEY_CURRENT_USER\" & sPath, "HardMonHandle", Nothing) Is Nothing Then
+                                Return True
+                            End If
+                        Case RegistryHive.LocalMachine
+                            If My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\" & sPath, "HardMonHandle", Nothing) Is Nothing Then
+                                Return True
+                            End If
+                    End Select
+                End If
+            End If
+        End If
+
+        Return False
+
+    End Function
+
+    Public Function RegistrySetValue(Root As RegistryHive, sPath As String, sName As String, sValue As Object, dDataType As RegistryValueKind) As Boolean
+
+        On Error Resume Next
+
+        Dim lLoop As Long
+        Dim rKey As RegistryKey
+
+        rKey = RegistryKey.OpenBaseKey(Root, RegistryView.Registry64)
+        If Len(sPath) > 0 Then
+            Dim sStrAr() As String
+            sStrAr = Split(sPath, "\")
+            If Len(sStrAr(0)) > 0 Then
+                For lLoop = 0 To UBound(sStrAr)
+                    rKey = rKey.OpenSubKey(sStrAr(lLoop), lLoop = UBound(sStrAr))
+                    If rKey Is Nothing Then
+                        ' A missing segment makes the whole path be created from the base key in
+                        ' one call, and the walk stops there.
+                        rKey = RegistryKey.OpenBaseKey(Root, RegistryView.Registry64).CreateSubKey(sPath)
+                        Exit For
+                    End If
+                Next
+                rKey.SetValue(sName, sValue, dDataType)
+                ' True only when the value reads back equal to what was written.
+                If rKey.GetValue(sName, Nothing) = sValue Then
+                    Return True
+                End If
+            End If
+        End If
+        Return False
+
+    End Function
+
+    Public Function RegistryGetValue(Root As RegistryHive, sPath As String, sValue As String, defaultValue As Object) As Object
+
+        On Error Resume Next
+
+        Dim lLoop As Long
+        Dim rKey As RegistryKey
+
+        rKey = RegistryKey.OpenBaseKey(Root, RegistryView.Registry64)
+        If Len(sPath) > 0 Then
+            Dim sStrAr() As String
+            sStrAr = Split(sPath, "\")
+            If Len(sStrAr(0)) > 0 Then
+                For lLoop = 0 To UBound(sStrAr)
+                    ' A missing key returns False and a missing value returns Nothing, not
+                    ' defaultValue. defaultValue comes back only for an empty or backslash-led
+                    ' path.
+                    rKey = rKey.OpenSubKey(sStrAr(lLoop), lLoop = UBound(sStrAr))
+                    If rKey Is Nothing Then
+                        Return False
+                    End If
+                Next
+                Return rKey.GetValue(sValue, Nothing)
+            Else
+                Return defaultValue
+            End If
+        Else
+            Return defaultValue
+        End If
+
+    End Function
+
+    Public Function RegistryExists(Root As RegistryHive, sPath As String, Optional sValue As String = Nothing) As Boolean
+
+        On Error Resume Next
+
+        Dim lLoop As Long
+        Dim rKey As RegistryKey
+
+        rKey = RegistryKey.OpenBaseKey(Root, RegistryView.Registry64)
+        ' An empty or backslash-led path falls through and returns False.
+        If Len(sPath) > 0 Then
+            Dim sStrAr() As String
+            sStrAr = Split(sPath, "\")
+            If Len(sStrAr(0)) > 0 Then
+                For lLoop = 0 To UBound(sStrAr)
+                    rKey = rKey.OpenSubKey(sStrAr(lLoop), lLoop = UBound(sStrAr))
+                    If rKey Is Nothing Then
+                        Return False
+                    End If
+                Next
+                ' With sValue omitted, only the key's existence is tested.
+                If sValue IsNot Nothing Then
+                    If rKey.GetValue(sValue, Nothing) IsNot Nothing Then
+                        Return True
+                    Else
+                        Return False
+                    End If
+                Else
+                    Return True
+                End If
+            End If
+        End If
+
+    End Function
+
+    ''' <summary>
+    ''' Maps a flag to 1 or 0 for storage as a DWORD.
+    ''' </summary>
+    Public Function BooleanToDWORD(bBoolean As Boolean) As Long
+
+        If bBoolean Then
+            Return 1
+        Else
+            Return 0
+        End If
+
+    End Function
+
+End Module
