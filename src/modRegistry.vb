@@ -26,9 +26,11 @@ Module modRegistry
                 Next
                 ' Returns False when a path segment or the named value is missing.
                 If rKey.GetValue(sName, Nothing) Is Nothing Then
+                    rKey.Close()
                     Return False
                 Else
                     rKey.DeleteValue(sName)
+                    rKey.Close()
                     Select Case Root
                         Case RegistryHive.CurrentUser
                             If My.Computer.Registry.GetValue("HKEY_CURRENT_USER\" & sPath, "HardMonHandle", Nothing) Is Nothing Then
@@ -71,8 +73,10 @@ Module modRegistry
                 rKey.SetValue(sName, sValue, dDataType)
                 ' True only when the value reads back equal to what was written.
                 If rKey.GetValue(sName, Nothing) = sValue Then
+                    rKey.Close()
                     Return True
                 End If
+                rKey.Close()
             End If
         End If
         Return False
@@ -100,7 +104,9 @@ Module modRegistry
                         Return False
                     End If
                 Next
-                Return rKey.GetValue(sValue, Nothing)
+                RegistryGetValue = rKey.GetValue(sValue, Nothing)
+                rKey.Close()
+                Return RegistryGetValue
             Else
                 Return defaultValue
             End If
@@ -132,11 +138,14 @@ Module modRegistry
                 ' With sValue omitted, only the key's existence is tested.
                 If sValue IsNot Nothing Then
                     If rKey.GetValue(sValue, Nothing) IsNot Nothing Then
+                        rKey.Close()
                         Return True
                     Else
+                        rKey.Close()
                         Return False
                     End If
                 Else
+                    rKey.Close()
                     Return True
                 End If
             End If
