@@ -205,16 +205,17 @@ Module modInterface
     ''' <summary>
     ''' Looks in the current skin's folder first, then in the shared Resources folder, so a skin
     ''' only needs to hold the images it changes. Returns Nothing when neither file exists.
-    ''' Bitmap.FromFile keeps the file open for as long as the image lives.
+    ''' The file is read through a stream, so it is not kept open and the path is resolved as File
+    ''' resolves it.
     ''' </summary>
     Public Function LoadPicture(ByVal sPictureName As String) As Bitmap
         On Error Resume Next
 
         If IO.File.Exists(sKDSettingsDir & "\Resources\Skins\" & sWidgetSkin & "\" & sPictureName) = True Then
-            LoadPicture = Bitmap.FromFile(sKDSettingsDir & "\Resources\Skins\" & sWidgetSkin & "\" & sPictureName)
+            LoadPicture = Bitmap.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(sKDSettingsDir & "\Resources\Skins\" & sWidgetSkin & "\" & sPictureName)))
             Exit Function
         ElseIf IO.File.Exists(sKDSettingsDir & "\Resources\" & sPictureName) = True Then
-            LoadPicture = Bitmap.FromFile(sKDSettingsDir & "\Resources\" & sPictureName)
+            LoadPicture = Bitmap.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(sKDSettingsDir & "\Resources\" & sPictureName)))
             Exit Function
         End If
         LoadPicture = Nothing
@@ -314,8 +315,8 @@ Module modInterface
 
     ''' <summary>
     ''' Returns the position of sSkin in sWidgetSkins, or -1. The comparison is exact and case
-    ''' sensitive. The loop only runs when the list has more than one entry; with one or none, -1 is
-    ''' returned.
+    ''' sensitive, but for "/" and "\", which count as the same separator. The loop only runs when
+    ''' the list has more than one entry; with one or none, -1 is returned.
     ''' </summary>
     Private Function SkinIndex(ByVal sSkin As String) As Integer
         On Error Resume Next
@@ -324,7 +325,7 @@ Module modInterface
 
         If UBound(sWidgetSkins) > 0 Then
             For i = 0 To UBound(sWidgetSkins)
-                If sSkin = sWidgetSkins(i) Then Return i
+                If Replace(sSkin, "/", "\") = Replace(sWidgetSkins(i), "/", "\") Then Return i
             Next
         End If
         Return -1

@@ -7,7 +7,7 @@ Module modStrings
         RemoveFilePath = sPath
         If Len(sPath) <> 0 Then
             If InStr(sPath, "\") Then
-                s = Split(sPath, "\")
+                s = Split(Replace(sPath, "/", "\"), "\")
                 iError = 0
                 ' Trailing separators leave empty last elements, so "C:\dir\" yields "dir"; the
                 ' loop drops at most 255 of them.
