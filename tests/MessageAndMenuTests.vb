@@ -179,4 +179,31 @@ Public Class MessageAndMenuTests
         Assert.Equal(0, Setting("WidgetTopMost"))
     End Sub
 
+    Private Declare Function XOpenDisplay Lib "libX11.so.6" (ByVal sName As IntPtr) As IntPtr
+    Private Declare Function XDefaultRootWindow Lib "libX11.so.6" (ByVal hDisplay As IntPtr) As IntPtr
+    Private Declare Function XCreateSimpleWindow Lib "libX11.so.6" (ByVal hDisplay As IntPtr, ByVal hParent As IntPtr, ByVal X As Integer, ByVal Y As Integer, ByVal Width As Integer, ByVal Height As Integer, ByVal BorderWidth As Integer, ByVal Border As IntPtr, ByVal Background As IntPtr) As IntPtr
+    Private Declare Function XSetClassHint Lib "libX11.so.6" (ByVal hDisplay As IntPtr, ByVal hWindow As IntPtr, ByVal Hint As IntPtr()) As Integer
+    Private Declare Function XStoreName Lib "libX11.so.6" (ByVal hDisplay As IntPtr, ByVal hWindow As IntPtr, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal sName As String) As Integer
+    Private Declare Function XMapRaised Lib "libX11.so.6" (ByVal hDisplay As IntPtr, ByVal hWindow As IntPtr) As Integer
+    Private Declare Function XFlush Lib "libX11.so.6" (ByVal hDisplay As IntPtr) As Integer
+    Private Declare Function XCloseDisplay Lib "libX11.so.6" (ByVal hDisplay As IntPtr) As Integer
+
+    <Fact>
+    Public Sub J17_TheWidgetComesUpAboveTheDesktopWorker()
+        StartWidget()
+        Dim hDisplay As IntPtr = XOpenDisplay(IntPtr.Zero)
+        Try
+            Dim hWorker As IntPtr = XCreateSimpleWindow(hDisplay, XDefaultRootWindow(hDisplay), 0, 0, 1280, 800, 0, IntPtr.Zero, IntPtr.Zero)
+            Dim sWorkerW As IntPtr = Runtime.InteropServices.Marshal.StringToHGlobalAnsi("WorkerW")
+            XSetClassHint(hDisplay, hWorker, {sWorkerW, sWorkerW})
+            XStoreName(hDisplay, hWorker, "Desktop worker")
+            XMapRaised(hDisplay, hWorker)
+            XFlush(hDisplay)
+            Assert.True(WaitFor(Function() Stacking().IndexOf("Beldadex Hardware Monitor") < Stacking().IndexOf("Desktop worker")))
+        Finally
+            ' Closing the connection also takes the worker window away.
+            XCloseDisplay(hDisplay)
+        End Try
+    End Sub
+
 End Class
