@@ -17,10 +17,12 @@ build() {
 
 display() {
     if [ -z "$DISPLAY" ]; then
-        export DISPLAY=:$((90 + RANDOM % 100))
+        n=90
+        while [ -e /tmp/.X$n-lock ]; do n=$((n + 1)); done
+        export DISPLAY=:$n
         Xvfb "$DISPLAY" -screen 0 1280x800x24 -nolisten tcp >/dev/null 2>&1 &
         trap "kill $! 2>/dev/null" EXIT
-        sleep 2
+        for _ in $(seq 50); do xdpyinfo >/dev/null 2>&1 && break; sleep 0.2; done
     fi
 }
 
