@@ -23,6 +23,7 @@ display() {
         Xvfb "$DISPLAY" -screen 0 1280x800x24 -nolisten tcp >/dev/null 2>&1 &
         trap "kill $! 2>/dev/null" EXIT
         for _ in $(seq 50); do xdpyinfo >/dev/null 2>&1 && break; sleep 0.2; done
+        echo "Xvfb on DISPLAY=$DISPLAY"
     fi
 }
 
