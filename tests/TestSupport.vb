@@ -76,12 +76,11 @@ Public Module TestSupport
         Return RegistryGetValue(SettingsHive, KeyPath, sName, Nothing)
     End Function
 
-    Public Function WriteSensors(ByVal sText As String) As String
+    Public Sub WriteSensors(ByVal sText As String)
         Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "hm-sensors.txt")
         IO.File.WriteAllText(sFile, sText)
         Environment.SetEnvironmentVariable("CPUIDSDK_SENSORS", sFile)
-        Return sFile
-    End Function
+    End Sub
 
     ''' <summary>
     ''' Starts the widget afresh on the given sensors and settings: the host's handle as InstanceID,
