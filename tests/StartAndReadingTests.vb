@@ -31,6 +31,8 @@ Public Class StartAndReadingTests
                  bWidgetCompact = False
                  Dim picture As Bitmap = Draw()
                  Assert.Equal(2 + 4 * (27 + 20 + 20) + 4, Widget.Height)
+                 ' Not scaled below its designed width, so the bars (Width - 56 less the labels) are wide.
+                 Assert.Equal(292, Widget.Width)
                  ' The CPU's title row follows the motherboard's three rows.
                  Assert.Equal(CpuIconColor.ToArgb, picture.GetPixel(13, 3 + 67 + 4 + 5).ToArgb)
 
