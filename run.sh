@@ -10,6 +10,8 @@ packages=${NUGET_PACKAGES:-$HOME/.nuget/packages}
 build() {
     mkdir -p bin
     gcc -shared -fPIC -Wall -o bin/libuser32.so stubs/user32.c -lX11
+    # A copy of the runtime named SelteDor, so that other processes see the widget by its name.
+    cp "$(readlink -f "$(command -v mono)")" bin/SelteDor
     dotnet build src -o bin -nologo -v q
     dotnet build stubs/BeldadexDoctor -o bin -nologo -v q
     dotnet build tests -o bin/tests -nologo -v q
@@ -51,6 +53,8 @@ start)
     # As the host's installer would: the art and skins into the settings folder.
     settings="/usr/share/Beldadex Products/Beldadex Doctor"
     mkdir -p "$settings" && cp -r src/Resources "$settings/"
+    # The desktop folder, which Windows always has, takes the debug log.
+    mkdir -p "$HOME/Desktop"
     export CPUIDSDK_SENSORS=${CPUIDSDK_SENSORS:-$root/stubs/sensors.txt}
     cd bin && mono BeldadexDoctor.exe ;;
 *) echo "usage: bash run.sh build|test|start" >&2; exit 2 ;;

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' STAND-IN for the parent program Beldadex Doctor, which is not to be had here. It does the host's
 ''' part and no more: it shows a small window, publishes its handle, writes the widget's default
-''' settings where absent, starts the widget (mono SelteDor.exe from its own folder), asks it for a
+''' settings where absent, starts the widget (SelteDor SelteDor.exe from its own folder), asks it for a
 ''' reading every 5 s and prints each 0x6F message the widget posts.
 ''' Verbs: "post N" posts 0x6F/N to the running widget; "set NAME VALUE" writes a setting.
 ''' </summary>
@@ -81,7 +81,8 @@ Public Class frmHost
         ' widget's own check for a Beldadex Doctor process can never pass here: this switch skips it.
         WriteValue(hive, "DebugCPUIDInIDE", 1, True)
 
-        Process.Start(New ProcessStartInfo("mono", """" & IO.Path.Combine(Application.StartupPath, "SelteDor.exe") & """") With {.UseShellExecute = False})
+        ' SelteDor is run.sh's copy of the Mono runtime, so that the widget's process is named SelteDor.
+        Process.Start(New ProcessStartInfo(IO.Path.Combine(Application.StartupPath, "SelteDor"), """" & IO.Path.Combine(Application.StartupPath, "SelteDor.exe") & """") With {.UseShellExecute = False})
         tmrRefresh.Start()
     End Sub
 
