@@ -21,9 +21,9 @@ Public Class SkinAndHelperTests
 
     <Fact>
     Public Sub J18_DebugModeWritesEachLogLineToTheDesktop()
-        Dim sLog As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "BeldadexPCDoctor.log")
-        IO.File.Delete(sLog)
         sDesktopDir = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
+        Dim sLog As String = IO.Path.Combine(sDesktopDir, "BeldadexPCDoctor.log")
+        IO.File.Delete(sLog)
         bDebugMode = False
         WriteLog("not kept")
         Assert.False(IO.File.Exists(sLog))
