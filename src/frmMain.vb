@@ -266,10 +266,14 @@ Public Class frmMain
         ' If the widget position is not locked
         If Not bWidgetLockPosition Then
 
-            Call modWindow.ReleaseCapture()
-            ' SendMessage does not return until the caption drag ends, so Left and Top already
-            ' hold the final position when they are compared below.
-            Call modWindow.SendMessage(Me.Handle, &HA1, 2, 0)
+            ' Only the left button drags: without a button down, the caption drag would go on until
+            ' the next click.
+            If e.Button = Windows.Forms.MouseButtons.Left Then
+                Call modWindow.ReleaseCapture()
+                ' SendMessage does not return until the caption drag ends, so Left and Top already
+                ' hold the final position when they are compared below.
+                Call modWindow.SendMessage(Me.Handle, &HA1, 2, 0)
+            End If
 
             If lWidgetX <> Me.Left Or lWidgetY <> Me.Top Then
                 lWidgetX = Me.Left
