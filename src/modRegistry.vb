@@ -2,7 +2,8 @@ Imports Microsoft.Win32
 
 ''' <summary>
 ''' Helpers that always open the 64-bit view and walk the path one segment at a time. Only the last
-''' segment is opened writable. An empty path, or one starting with a backslash, is not walked.
+''' segment is opened writable, and only to set or delete a value; reads open every segment
+''' read-only. An empty path, or one starting with a backslash, is not walked.
 ''' </summary>
 Module modRegistry
 
@@ -33,11 +34,11 @@ Module modRegistry
                     rKey.Close()
                     Select Case Root
                         Case RegistryHive.CurrentUser
-                            If My.Computer.Registry.GetValue("HKEY_CURRENT_USER\" & sPath, "HardMonHandle", Nothing) Is Nothing Then
+                            If RegistryGetValue(RegistryHive.CurrentUser, sPath, sName, Nothing) Is Nothing Then
                                 Return True
                             End If
                         Case RegistryHive.LocalMachine
-                            If My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\" & sPath, "HardMonHandle", Nothing) Is Nothing Then
+                            If RegistryGetValue(RegistryHive.LocalMachine, sPath, sName, Nothing) Is Nothing Then
                                 Return True
                             End If
                     End Select
@@ -96,15 +97,14 @@ Module modRegistry
             sStrAr = Split(sPath, "\")
             If Len(sStrAr(0)) > 0 Then
                 For lLoop = 0 To UBound(sStrAr)
-                    ' A missing key returns False and a missing value returns Nothing, not
-                    ' defaultValue. defaultValue comes back only for an empty or backslash-led
-                    ' path.
-                    rKey = rKey.OpenSubKey(sStrAr(lLoop), lLoop = UBound(sStrAr))
+                    ' A missing key or value, like an empty or backslash-led path, returns
+                    ' defaultValue.
+                    rKey = rKey.OpenSubKey(sStrAr(lLoop), False)
                     If rKey Is Nothing Then
-                        Return False
+                        Return defaultValue
                     End If
                 Next
-                RegistryGetValue = rKey.GetValue(sValue, Nothing)
+                RegistryGetValue = rKey.GetValue(sValue, defaultValue)
                 rKey.Close()
                 Return RegistryGetValue
             Else
@@ -130,7 +130,7 @@ Module modRegistry
             sStrAr = Split(sPath, "\")
             If Len(sStrAr(0)) > 0 Then
                 For lLoop = 0 To UBound(sStrAr)
-                    rKey = rKey.OpenSubKey(sStrAr(lLoop), lLoop = UBound(sStrAr))
+                    rKey = rKey.OpenSubKey(sStrAr(lLoop), False)
                     If rKey Is Nothing Then
                         Return False
                     End If

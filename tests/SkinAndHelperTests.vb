@@ -85,16 +85,19 @@ Public Class SkinAndHelperTests
     <Fact>
     Public Sub RegistryHelpersOnAMissingKeyOrValue()
         Const sMissingKey As String = "Software\Beldadex Products\No Such Key"
-        Assert.Equal(False, RegistryGetValue(RegistryHive.CurrentUser, sMissingKey, "Value", 5))
+        Assert.Equal(5, RegistryGetValue(RegistryHive.CurrentUser, sMissingKey, "Value", 5))
         Assert.False(RegistryExists(RegistryHive.CurrentUser, sMissingKey))
         Assert.False(RegistryDeleteValue(RegistryHive.CurrentUser, sMissingKey, "Value"))
 
         Assert.True(RegistrySetValue(RegistryHive.CurrentUser, KeyPath, "Present", 1, RegistryValueKind.DWord))
-        Assert.Null(RegistryGetValue(RegistryHive.CurrentUser, KeyPath, "Absent", 5))
+        Assert.Equal(5, RegistryGetValue(RegistryHive.CurrentUser, KeyPath, "Absent", 5))
         Assert.False(RegistryExists(RegistryHive.CurrentUser, KeyPath, "Absent"))
         Assert.True(RegistryExists(RegistryHive.CurrentUser, KeyPath))
         Assert.False(RegistryDeleteValue(RegistryHive.CurrentUser, KeyPath, "Absent"))
         Assert.Equal(5, RegistryGetValue(RegistryHive.CurrentUser, "", "Present", 5))
+        ' A delete reports on the value it deleted, whatever else the key holds.
+        RegistrySetValue(RegistryHive.CurrentUser, KeyPath, "HardMonHandle", 1, RegistryValueKind.DWord)
+        Assert.True(RegistryDeleteValue(RegistryHive.CurrentUser, KeyPath, "Present"))
     End Sub
 
 End Class
