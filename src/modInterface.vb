@@ -76,6 +76,7 @@ Module modInterface
 
         Dim myPen As New Pen(ColorTranslator.FromHtml(HTMLColor), 1)
         myGraphics.DrawLine(myPen, X1, Y1, X2, Y2)
+        myPen.Dispose()
 
     End Sub
 
@@ -90,6 +91,7 @@ Module modInterface
         Dim myTextSize As Size
 
         myTextSize = TextRenderer.MeasureText(sText, myFont)
+        myFont.Dispose()
 
         Return myTextSize.Width
 
@@ -101,6 +103,7 @@ Module modInterface
         Dim myFont As New Font("Arial", FontSize, FontStyle.Regular, GraphicsUnit.Point)
         Dim myTextSize As Size
         myTextSize = TextRenderer.MeasureText(sText, myFont)
+        myFont.Dispose()
         Return myTextSize.Height
 
     End Function
@@ -138,6 +141,7 @@ Module modInterface
 
         myRectangle = New Rectangle(X, Y, lTextWidth, lTextHeight)
         TextRenderer.DrawText(myGraphics, sText, myFont, myRectangle, ColorTranslator.FromHtml(HTMLColor), Color.Transparent, Flags)
+        myFont.Dispose()
 
     End Sub
 
@@ -315,15 +319,14 @@ Module modInterface
 
     ''' <summary>
     ''' Returns the position of sSkin in sWidgetSkins, or -1. The comparison is exact and case
-    ''' sensitive, but for "/" and "\", which count as the same separator. The loop only runs when
-    ''' the list has more than one entry; with one or none, -1 is returned.
+    ''' sensitive, but for "/" and "\", which count as the same separator. An empty list gives -1.
     ''' </summary>
     Private Function SkinIndex(ByVal sSkin As String) As Integer
         On Error Resume Next
 
         Dim i As Integer
 
-        If UBound(sWidgetSkins) > 0 Then
+        If UBound(sWidgetSkins) >= 0 Then
             For i = 0 To UBound(sWidgetSkins)
                 If Replace(sSkin, "/", "\") = Replace(sWidgetSkins(i), "/", "\") Then Return i
             Next
@@ -640,8 +643,8 @@ Module modInterface
             For i = 1 To UBound(GPUDevice)
                 If GPUDevice(i).Temperature <> -1 Or GPUDevice(i).Utilization <> -1 Then
                     If bWidgetCompact = False Then
-                        DrawPicture(myGraphics, sPictureGPU, 8, lCheckerPosition + 3, 12, 12)
-                        DrawText(myGraphics, GPUDevice(i).Name, 24, lCheckerPosition + 4, frmMain.Width - 28, TextHeight(GPUDevice(i).Name, 8), SkinValueTitleColor, 8, TextFormatFlags.WordEllipsis, True)
+                        DrawPicture(myGraphics, sPictureGPU, 8, lCheckerPosition + 4, 12, 12)
+                        DrawText(myGraphics, GPUDevice(i).Name, 24, lCheckerPosition + 3, frmMain.Width - 28, TextHeight(GPUDevice(i).Name, 8), SkinValueTitleColor, 8, TextFormatFlags.WordEllipsis, True)
                         lCheckerPosition = lCheckerPosition + 27
                         If GPUDevice(i).Utilization <> -1 Then
                             DrawText(myGraphics, lng_Usage, 6, lCheckerPosition, , , SkinValueTitleColor)
@@ -770,10 +773,11 @@ Module modInterface
                         End If
                         If DiskDevice(i).Utilization <> -1 Then
                             lMaxWidth = lMaxWidth - TextWidth("100 %", 8)
-                            If DiskDevice(i).Utilization < 65 Then
+                            ' The disk bands of the full layout's bar, 50 and 75.
+                            If DiskDevice(i).Utilization < 50 Then
                                 sTextColor = SkinValueTitleColor
                             Else
-                                If DiskDevice(i).Utilization < 85 Then
+                                If DiskDevice(i).Utilization < 75 Then
                                     sTextColor = SkinValueWarningTextColor
                                 Else
                                     sTextColor = SkinValueCriticalTextColor
