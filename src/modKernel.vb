@@ -68,6 +68,8 @@ Module modKernel
 
         On Error Resume Next
         lTime = Environment.TickCount
+        ' SaveSettings below resets the shared lTime, so the load keeps its own start.
+        Dim lLoadTime As Integer = lTime
 
         ' A truthy GlobalSettings value under the machine hive sends every read to LocalMachine. A
         ' missing key or value reads as False and falls back to CurrentUser.
@@ -171,9 +173,7 @@ Module modKernel
             SaveSettings()
         End If
 
-        ' lTime is shared, so the SaveSettings call above resets it, and the time logged then
-        ' counts only from that reset.
-        WriteLog("Beldadex HardMon Utility: Load Settings: " & Environment.TickCount - lTime & " ms")
+        WriteLog("Beldadex HardMon Utility: Load Settings: " & Environment.TickCount - lLoadTime & " ms")
 
     End Sub
 
@@ -304,11 +304,11 @@ again:
             ' which is 0 on the first pass.
             lLogLen = FileLen(sLogFile)
             sFinalText = "[" & Now & "] " & sString & vbNewLine
-            My.Computer.FileSystem.WriteAllText(sLogFile, sFinalText, True)
+            My.Computer.FileSystem.WriteAllText(sLogFile, sFinalText, True, New System.Text.UTF8Encoding(False))
 
-            ' Len counts characters and FileLen counts bytes, so this check holds only when each
-            ' character is stored as one byte.
-            If FileLen(sLogFile) <> lLogLen + Len(sFinalText) Then
+            ' FileLen counts bytes, so the line is counted in the UTF-8 bytes it was written in
+            ' (with no byte order mark).
+            If FileLen(sLogFile) <> lLogLen + System.Text.Encoding.UTF8.GetByteCount(sFinalText) Then
                 ' At most five retries one second apart, so the caller can block for about 5 s.
                 ' Each retry appends the line again.
                 If bCounter < 5 Then
