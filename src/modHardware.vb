@@ -50,16 +50,15 @@ Module modHardware
         Dim nSensor As Integer
         Dim nCoreCount As Integer
         Dim nCoresTemp As Integer
-        Dim nCPUClass As Integer
+        Dim nCoresSensorTemp As Integer
         Dim nCPUTemp As Integer
 
-        Dim nMBCount As Integer
+        Dim nMBLowestTemp As Integer
         Dim nMBTemp As Integer
-        Dim nMBSCount As Integer
-        Dim nMBTHRMCount As Integer
+        Dim nMBSysTemp As Integer
+        Dim nMBThrmTemp As Integer
 
         Dim sSensorName As String = ""
-        Dim nSDKClass As Integer
         Dim sConcatStr As String = ""
 
         ' Must run before the device count and the sensor reads below.
@@ -96,11 +95,11 @@ Module modHardware
             ' or below as "no reading".
             nCoresTemp = 0
             nCPUTemp = 0
-            nCPUClass = 0
-            nMBCount = 0
+            nCoresSensorTemp = 0
+            nMBLowestTemp = 0
             nMBTemp = 0
-            nMBSCount = 0
-            nMBTHRMCount = 0
+            nMBSysTemp = 0
+            nMBThrmTemp = 0
 
             '### Untuk information
             sConcatStr += "####" & sName & "###" & nDeviceClass
@@ -155,7 +154,7 @@ Module modHardware
                 End If
                 ' The class code passed in selects the sensor group; name, value, average and
                 ' minimum come back through the ByRef arguments.
-                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 4096, nSDKClass, sSensorName, nObtainTime, currentValue, nAverage, nMin)
+                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 4096, nSensorID, sSensorName, nObtainTime, currentValue, nAverage, nMin)
                 If bAns Then
                     ' & formats numbers with the current culture, so the decimal separator in the
                     ' summary can be a comma.
@@ -176,7 +175,7 @@ Module modHardware
                     K = 0
                     Exit For
                 End If
-                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 8192, nSDKClass, sSensorName, nObtainTime, currentValue, nAverage, nMin)
+                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 8192, nSensorID, sSensorName, nObtainTime, currentValue, nAverage, nMin)
                 If bAns Then
                     '--- CPU Temperatures: CORE COUNT, AVERAGE
                     '--- Motherboard Temperatures: SYS, THRM, MAINBOARD, FIRST
@@ -195,7 +194,7 @@ Module modHardware
                                 nCoresTemp += Math.Round(currentValue, 1)
                             Else
                                 If InStr(sSensorName, "Cores") <> 0 Then
-                                    nCPUClass = Math.Round(currentValue, 1)
+                                    nCoresSensorTemp = Math.Round(currentValue, 1)
                                 Else
                                     nCPUTemp = Math.Round(currentValue, 1)
                                 End If
@@ -221,20 +220,20 @@ Module modHardware
                             Else
 
                                 If InStr(UCase(sSensorName), "THRM") <> 0 Then
-                                    nMBTHRMCount = Math.Round(currentValue, 1)
+                                    nMBThrmTemp = Math.Round(currentValue, 1)
                                 Else
 
                                     If InStr(UCase(sSensorName), "SYS") <> 0 Then
-                                        nMBSCount = Math.Round(currentValue, 1)
+                                        nMBSysTemp = Math.Round(currentValue, 1)
                                     Else
                                         ' Keeps the lowest of the remaining readings. While the
                                         ' kept value is zero or below, the next reading replaces
                                         ' it.
-                                        If nMBCount <= 0 Then
-                                            nMBCount = Math.Round(currentValue, 1)
+                                        If nMBLowestTemp <= 0 Then
+                                            nMBLowestTemp = Math.Round(currentValue, 1)
                                         Else
 
-                                            If Math.Round(currentValue, 1) < nMBCount Then nMBCount = Math.Round(currentValue, 1)
+                                            If Math.Round(currentValue, 1) < nMBLowestTemp Then nMBLowestTemp = Math.Round(currentValue, 1)
                                         End If
                                     End If
                                 End If
@@ -257,7 +256,7 @@ Module modHardware
                     K = 0
                     Exit For
                 End If
-                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 12288, nSDKClass, sSensorName, nObtainTime, currentValue, nAverage, nMin)
+                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 12288, nSensorID, sSensorName, nObtainTime, currentValue, nAverage, nMin)
                 If bAns Then
                     ' Fan values are not rounded, so the summary shows the full Single value.
                     sConcatStr += ";FAN-" & sSensorName & "=" & currentValue
@@ -277,7 +276,7 @@ Module modHardware
                     K = 0
                     Exit For
                 End If
-                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 61440, nSDKClass, sSensorName, nObtainTime, currentValue, nAverage, nMin)
+                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 61440, nSensorID, sSensorName, nObtainTime, currentValue, nAverage, nMin)
                 If bAns Then
                     '--- CPU/L2 CACHE
                     sConcatStr += ";CLOCKSPEED-" & sSensorName & "=" & Math.Round(currentValue, 1)
@@ -298,7 +297,7 @@ Module modHardware
                     K = 0
                     Exit For
                 End If
-                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 57344, nSDKClass, sSensorName, nObtainTime, currentValue, nAverage, nMin)
+                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 57344, nSensorID, sSensorName, nObtainTime, currentValue, nAverage, nMin)
                 If bAns Then
                     sConcatStr += ";" & "UTILIZATION-" & sSensorName & "=" & Math.Round(currentValue, 1)
                     Select Case nDeviceClass
@@ -340,7 +339,7 @@ Module modHardware
                     K = 0
                     Exit For
                 End If
-                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 16384, nSDKClass, sSensorName, nObtainTime, currentValue, nAverage, nMin)
+                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 16384, nSensorID, sSensorName, nObtainTime, currentValue, nAverage, nMin)
                 ' Readings of zero or below are left out of the summary for this class; the LEVEL
                 ' class does the same.
                 If bAns And currentValue > 0 Then
@@ -362,7 +361,7 @@ Module modHardware
                     Exit For
                 End If
 
-                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 20480, nSDKClass, sSensorName, nObtainTime, currentValue, nAverage, nMin)
+                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 20480, nSensorID, sSensorName, nObtainTime, currentValue, nAverage, nMin)
                 If bAns Then
                     sConcatStr += ";" & "POWER-" & sSensorName & "=" & Convert.ToString(Math.Round(currentValue, 1))
                     If bFirstCheck Then WriteLog("Beldadex HardMon Utility: Sensor " & nSensor + 1 & " """ & sSensorName & """ Value = " & Convert.ToString(Math.Round(currentValue, 1)))
@@ -381,7 +380,7 @@ Module modHardware
                     K = 0
                     Exit For
                 End If
-                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 24576, nSDKClass, sSensorName, nObtainTime, currentValue, nAverage, nMin)
+                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 24576, nSensorID, sSensorName, nObtainTime, currentValue, nAverage, nMin)
                 If bAns Then
                     sConcatStr += ";" & "FAN_PWM-" & sSensorName & "=" & Convert.ToString(Math.Round(currentValue, 0))
                     If bFirstCheck Then WriteLog("Beldadex HardMon Utility: Sensor " & nSensor + 1 & " """ & sSensorName & """ Value = " & Convert.ToString(Math.Round(currentValue, 0)))
@@ -400,7 +399,7 @@ Module modHardware
                     K = 0
                     Exit For
                 End If
-                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 49152, nSDKClass, sSensorName, nObtainTime, currentValue, nAverage, nMin)
+                bAns = SDKInstance.GetSensorInfos(nDevice, nSensor, 49152, nSensorID, sSensorName, nObtainTime, currentValue, nAverage, nMin)
                 If bAns And currentValue > 0 Then
                     sConcatStr += ";" & "LEVEL-" & sSensorName & "=" & Convert.ToString(Math.Round(currentValue, 0))
                     If bFirstCheck Then WriteLog("Beldadex HardMon Utility: Sensor " & nSensor + 1 & " """ & sSensorName & """ Value = " & Convert.ToString(Math.Round(currentValue, 0)))
@@ -423,7 +422,7 @@ Module modHardware
                             CPUDevice(UBound(CPUDevice)).Temperature = nCoresTemp / nCoreCount
                         Else
 
-                            If nCPUClass > 0 Then CPUDevice(UBound(CPUDevice)).Temperature = nCPUClass
+                            If nCoresSensorTemp > 0 Then CPUDevice(UBound(CPUDevice)).Temperature = nCoresSensorTemp
                         End If
 
                     End If
@@ -435,16 +434,16 @@ Module modHardware
                         MotherboardDevice(UBound(MotherboardDevice)).Temperature = nMBTemp
                     Else
 
-                        If nMBTHRMCount > 0 Then
-                            MotherboardDevice(UBound(MotherboardDevice)).Temperature = nMBTHRMCount
+                        If nMBThrmTemp > 0 Then
+                            MotherboardDevice(UBound(MotherboardDevice)).Temperature = nMBThrmTemp
                         Else
 
-                            If nMBSCount > 0 Then
-                                MotherboardDevice(UBound(MotherboardDevice)).Temperature = nMBSCount
+                            If nMBSysTemp > 0 Then
+                                MotherboardDevice(UBound(MotherboardDevice)).Temperature = nMBSysTemp
                             Else
 
-                                If nMBCount > 0 Then
-                                    MotherboardDevice(UBound(MotherboardDevice)).Temperature = nMBCount
+                                If nMBLowestTemp > 0 Then
+                                    MotherboardDevice(UBound(MotherboardDevice)).Temperature = nMBLowestTemp
                                 End If
                             End If
                         End If
