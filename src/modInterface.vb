@@ -426,7 +426,7 @@ Module modInterface
         ' only.
         lTime = Environment.TickCount
         Dim lHeight As Integer = CalculateInterfaceHeight()
-        Dim lTemperatureWarning As Integer, lCheckerPosition As Integer, lMaxWidth As Integer, lStartWidth As Integer
+        Dim lBarTemperature As Integer, lCheckerPosition As Integer, lMaxWidth As Integer, lStartWidth As Integer
         Dim sTextColor As String, sTemperature As String
 
         ' CalculateInterfaceHeight returns 6 (2 at the top plus 4 at the bottom) only when no
@@ -487,8 +487,8 @@ Module modInterface
                             DrawText(myGraphics, lng_Temperature, 6, lCheckerPosition, , , SkinValueTitleColor)
                             ' The bar only spans 0..100, so the value is capped for the bar alone.
                             ' The text beside it still shows the real reading.
-                            If MotherboardDevice(i).Temperature > 100 Then lTemperatureWarning = 100 Else lTemperatureWarning = MotherboardDevice(i).Temperature
-                            DrawProgressBar(myGraphics, lStartWidth, lCheckerPosition, frmMain.Width - lStartWidth - 56, 12, lTemperatureWarning, True, lTempMotherboardWarning, lTempMotherboardCritical)
+                            If MotherboardDevice(i).Temperature > 100 Then lBarTemperature = 100 Else lBarTemperature = MotherboardDevice(i).Temperature
+                            DrawProgressBar(myGraphics, lStartWidth, lCheckerPosition, frmMain.Width - lStartWidth - 56, 12, lBarTemperature, True, lTempMotherboardWarning, lTempMotherboardCritical)
                             DrawPicture(myGraphics, GetTrendPicture(MotherboardDevice(i).Temperature, LastMotherboardDevice(i).Temperature), lStartWidth + frmMain.Width - lStartWidth - 50, lCheckerPosition, 12, 12)
                             If bTempCelsius Then
                                 sTemperature = MotherboardDevice(i).Temperature & " C"
@@ -577,8 +577,8 @@ Module modInterface
                         End If
                         If CPUDevice(i).Temperature <> -1 Then
                             DrawText(myGraphics, lng_Temperature, 6, lCheckerPosition, , , SkinValueTitleColor)
-                            If CPUDevice(i).Temperature > 100 Then lTemperatureWarning = 100 Else lTemperatureWarning = CPUDevice(i).Temperature
-                            DrawProgressBar(myGraphics, lStartWidth, lCheckerPosition, frmMain.Width - lStartWidth - 56, 12, lTemperatureWarning, True, lTempCPUWarning, lTempCPUCritical)
+                            If CPUDevice(i).Temperature > 100 Then lBarTemperature = 100 Else lBarTemperature = CPUDevice(i).Temperature
+                            DrawProgressBar(myGraphics, lStartWidth, lCheckerPosition, frmMain.Width - lStartWidth - 56, 12, lBarTemperature, True, lTempCPUWarning, lTempCPUCritical)
                             DrawPicture(myGraphics, GetTrendPicture(CPUDevice(i).Temperature, LastCPUDevice(i).Temperature), lStartWidth + frmMain.Width - lStartWidth - 50, lCheckerPosition, 12, 12)
                             If bTempCelsius Then
                                 sTemperature = CPUDevice(i).Temperature & " C"
@@ -655,8 +655,8 @@ Module modInterface
                         End If
                         If GPUDevice(i).Temperature <> -1 Then
                             DrawText(myGraphics, lng_Temperature, 6, lCheckerPosition, , , SkinValueTitleColor)
-                            If GPUDevice(i).Temperature > 100 Then lTemperatureWarning = 100 Else lTemperatureWarning = GPUDevice(i).Temperature
-                            DrawProgressBar(myGraphics, lStartWidth, lCheckerPosition, frmMain.Width - lStartWidth - 56, 12, lTemperatureWarning, True, lTempGPUWarning, lTempGPUCritical)
+                            If GPUDevice(i).Temperature > 100 Then lBarTemperature = 100 Else lBarTemperature = GPUDevice(i).Temperature
+                            DrawProgressBar(myGraphics, lStartWidth, lCheckerPosition, frmMain.Width - lStartWidth - 56, 12, lBarTemperature, True, lTempGPUWarning, lTempGPUCritical)
                             DrawPicture(myGraphics, GetTrendPicture(GPUDevice(i).Temperature, LastGPUDevice(i).Temperature), lStartWidth + frmMain.Width - lStartWidth - 50, lCheckerPosition, 12, 12)
                             If bTempCelsius Then
                                 sTemperature = GPUDevice(i).Temperature & " C"
@@ -733,8 +733,8 @@ Module modInterface
                         End If
                         If DiskDevice(i).Temperature <> -1 Then
                             DrawText(myGraphics, lng_Temperature, 6, lCheckerPosition, , , SkinValueTitleColor)
-                            If DiskDevice(i).Temperature > 100 Then lTemperatureWarning = 100 Else lTemperatureWarning = DiskDevice(i).Temperature
-                            DrawProgressBar(myGraphics, lStartWidth, lCheckerPosition, frmMain.Width - lStartWidth - 56, 12, lTemperatureWarning, True, lTempDiskWarning, lTempDiskCritical)
+                            If DiskDevice(i).Temperature > 100 Then lBarTemperature = 100 Else lBarTemperature = DiskDevice(i).Temperature
+                            DrawProgressBar(myGraphics, lStartWidth, lCheckerPosition, frmMain.Width - lStartWidth - 56, 12, lBarTemperature, True, lTempDiskWarning, lTempDiskCritical)
                             DrawPicture(myGraphics, GetTrendPicture(DiskDevice(i).Temperature, LastDiskDevice(i).Temperature), lStartWidth + frmMain.Width - lStartWidth - 50, lCheckerPosition, 12, 12)
                             If bTempCelsius Then
                                 sTemperature = DiskDevice(i).Temperature & " C"
