@@ -48,7 +48,7 @@ Module modKernel
     Public lTempMotherboardWarning As Integer                               'Motherboard warning temperature
 
     Public lTempCPUCritical As Integer                                      'CPU critical temperature
-    Public lTempCPUWarning                                                  'CPU warning temperature
+    Public lTempCPUWarning As Integer                                       'CPU warning temperature
 
     Public lTempGPUCritical As Integer                                      'GPU critical temperature
     Public lTempGPUWarning As Integer                                       'GPU warning temperature
