@@ -510,14 +510,13 @@ Module modHardware
         Dim nWhy As Integer
         Dim bAns As Boolean
         Dim msg As String
-        Dim nRet As Integer
         Dim sDir As String
 
         ' Relative to the current working directory, so the target depends on where the program
         ' was started. The change applies to the whole process.
         sDir = "..\..\..\..\..\bin\"
-        ' nRet is never read; Init runs whether or not the directory change worked.
-        nRet = SetCurrentDirectory(sDir)
+        ' Init runs whether or not the directory change worked.
+        SetCurrentDirectory(sDir)
 
         ' Initialize SDK
         bAns = SDKInstance.Init(Nothing, "cpuidsdk.dll", Integer.MaxValue, nError, nWhy)
